@@ -5,11 +5,13 @@ Public Class ProfileStandIn
 
     Public Overrides Function GetPropertyValues(ByVal context As SettingsContext, ByVal properties As SettingsPropertyCollection) As SettingsPropertyValueCollection
         Dim values As New SettingsPropertyValueCollection
+        Dim stored As DataTable = Db.Run("SELECT Name, Value FROM Profiles WHERE UserName = @p0", context("UserName"))
+        stored.PrimaryKey = {stored.Columns("Name")}
         For Each prop As SettingsProperty In properties
             If prop.SerializeAs = SettingsSerializeAs.ProviderSpecific Then prop.SerializeAs = SettingsSerializeAs.String
             Dim value As New SettingsPropertyValue(prop)
-            Dim rows As DataRowCollection = Db.Run("SELECT Value FROM Profiles WHERE UserName = @p0 AND Name = @p1", context("UserName"), prop.Name).Rows
-            If rows.Count > 0 Then value.SerializedValue = rows(0)(0)
+            Dim row As DataRow = stored.Rows.Find(prop.Name)
+            If row IsNot Nothing Then value.SerializedValue = row("Value")
             values.Add(value)
         Next
         Return values
