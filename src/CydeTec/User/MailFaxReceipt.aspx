@@ -5,7 +5,7 @@
   <form runat="server">
     <h1>Mail/Fax Submission Receipt</h1>
     <p>Fax: <asp:Label ID="lblFaxNumber" runat="server" /></p>
-    <p><asp:HyperLink ID="lnkPriintPage" runat="server" NavigateUrl="#">Print this page</asp:HyperLink></p>
+    <p><asp:HyperLink ID="lnkPrintPage" runat="server" NavigateUrl="#">Print this page</asp:HyperLink></p>
     <p>E-mail: <asp:Label ID="lblEmailAddress" runat="server" /></p>
     <p>P.O. Box: <asp:Label ID="lblPoBox" runat="server" /></p>
     <p><asp:Label ID="lblUserInfo" runat="server" /></p>

@@ -17,7 +17,7 @@ Public Class CydeTec_User_MailFaxReceipt
     Implements IReceiptViewImpression
 
     Protected WithEvents lblEmailAddress As Label
-    Protected WithEvents lnkPriintPage As HyperLink
+    Protected WithEvents lnkPrintPage As HyperLink
     Protected WithEvents lblFaxNumber As Label
     Protected WithEvents lblPoBox As Label
     Protected WithEvents lblObsaliaPromoNumber As Label
@@ -160,7 +160,7 @@ Public Class CydeTec_User_MailFaxReceipt
 
         If Request.IsAuthenticated Then
             ' Returning false stops the link from navigating after the print dialog opens.
-            lnkPriintPage.Attributes.Add("onclick", "window.print(); return false;")
+            lnkPrintPage.Attributes.Add("onclick", "window.print(); return false;")
 
             ' A missing cart gives CartID 0 rather than stopping the page.
             If Profile.CartID > 0 Then
