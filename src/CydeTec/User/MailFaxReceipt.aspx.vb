@@ -164,12 +164,12 @@ Public Class CydeTec_User_MailFaxReceipt
 
             ' A missing cart gives CartID 0 rather than stopping the page.
             If Profile.CartID > 0 Then
-                CartID = Integer.Parse(Profile.CartID)
+                CartID = Profile.CartID
             Else
                 CartID = 0
             End If
             If Profile.SubmissionID > 0 Then
-                SubmissionID = Integer.Parse(Profile.SubmissionID)
+                SubmissionID = Profile.SubmissionID
             Else
                 ' Without a submission ID there is nothing to show. Redirect without False ends
                 ' the request here, so the rest of Load does not run.
@@ -183,7 +183,7 @@ Public Class CydeTec_User_MailFaxReceipt
                     ' Records the banner view only on the first GET, not on postbacks. The
                     ' presenter reports the outcome through AdImpression, which sets
                     ' _isBannerTracked.
-                    impressionPresenter.AddAdImpression(Convert.ToInt16(3), Profile.UserName.ToString(), HttpContext.Current.Request.Url.AbsoluteUri, "BFG_Banner.jpg", 1, 0)
+                    impressionPresenter.AddAdImpression(3, Profile.UserName, HttpContext.Current.Request.Url.AbsoluteUri, "BFG_Banner.jpg", 1, 0)
                     pageLoadCount = 1
                     ' If the presenter did not set AdImpression to True, the user is sent to the
                     ' error page instead of the receipt.
@@ -261,7 +261,7 @@ Public Class CydeTec_User_MailFaxReceipt
 
     Protected Sub btnTrackAd_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs)
         ' Same call as the view on load, except the last two arguments are 0, 1 instead of 1, 0.
-        impressionPresenter.AddAdImpression(Convert.ToInt16(3), Profile.UserName.ToString(), HttpContext.Current.Request.Url.AbsoluteUri, "BFG_Banner.jpg", 0, 1)
+        impressionPresenter.AddAdImpression(3, Profile.UserName, HttpContext.Current.Request.Url.AbsoluteUri, "BFG_Banner.jpg", 0, 1)
         ' The external link is followed only when the presenter confirmed the click through
         ' AdImpression.
         If _isBannerTracked Then
