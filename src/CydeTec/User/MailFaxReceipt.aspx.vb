@@ -176,8 +176,7 @@ Public Class CydeTec_User_MailFaxReceipt
                 Context.Response.Redirect("~/CydeTec/User/dashboard.aspx")
             End If
 
-            If Page.IsPostBack Then
-            Else
+            If Not Page.IsPostBack Then
                 LoadPageData()
                 If (pageLoadCount = 0) Then
                     ' Records the banner view only on the first GET, not on postbacks. The
